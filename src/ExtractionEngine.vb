@@ -75,7 +75,13 @@ Public Class ExtractionEngine
                                    Dim extractPath As String = fileInfo.DirectoryName
 
                                    ' Estraiamo direttamente nella directory originale (senza creare sottocartelle extra)
-                                   System.IO.Compression.ZipFile.ExtractToDirectory(zipPath, extractPath, True)
+                                   Using archive As ZipArchive = ZipFile.OpenRead(zipPath)
+                                       For Each entry As ZipArchiveEntry In archive.Entries
+                                           Dim targetPath As String = Path.Combine(extractPath, entry.FullName)
+                                           IO.Directory.CreateDirectory(Path.GetDirectoryName(targetPath))
+                                           If entry.Name <> "" Then entry.ExtractToFile(targetPath, True)
+                                       Next
+                                   End Using
 
                                    ' The archive is deleted only after extraction succeeds. If
                                    ' extraction fails, the zip stays and its size is not added to
