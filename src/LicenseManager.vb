@@ -12,6 +12,7 @@ Public Class LicenseManager
     Private Const PLATFORM As String = "windows"
 
     Private ReadOnly LICENSE_FILE As String
+    Private ReadOnly LICENSE_URL As String = If(Environment.GetEnvironmentVariable("UNZIP_LICENSE_API"), LICENSE_API)
 
     Public ReadOnly Property DeviceId As String
 
@@ -56,7 +57,7 @@ Public Class LicenseManager
             Using client As New HttpClient()
                 client.Timeout = TimeSpan.FromSeconds(15)
                 Dim content As New StringContent(jsonBody, Encoding.UTF8, "application/json")
-                Dim response = Await client.PostAsync(LICENSE_API, content)
+                Dim response = Await client.PostAsync(LICENSE_URL, content)
                 Dim responseBody = Await response.Content.ReadAsStringAsync()
                 ' The body is parsed whatever the HTTP status, so an error reply written in
                 ' JSON still reaches the callers' code checks.
