@@ -42,7 +42,7 @@ Public Class ExtractionEngine
     ''' <summary>
     ''' Only counts the archives and sums their sizes in bytes, without extracting anything.
     ''' </summary>
-    Public Async Function ExtractZipsAsync(ByVal directory As String) As Task(Of (Integer, Long))
+    Public Async Function ScanZipsAsync(ByVal directory As String) As Task(Of (Integer, Long))
         Return Await Task.Run(Function()
                                   Dim zipFiles As String() = IO.Directory.GetFiles(directory, "*.zip", SearchOption.AllDirectories)
                                   Dim totalSize As Long = zipFiles.Sum(Function(f) New FileInfo(f).Length)

@@ -138,7 +138,7 @@ Partial Public Class MainForm
         lblStats.Visible = True
 
         lblProgress.Text = "Scansione archivi in corso..."
-        Dim scanResults = Await extractionEngine.ExtractZipsAsync(directory)
+        Dim scanResults = Await extractionEngine.ScanZipsAsync(directory)
 
         Dim totalFiles = scanResults.Item1
         Dim totalSize = scanResults.Item2

@@ -39,7 +39,7 @@ Public Class ExtractionEngineTests
         AddHandler engine.ProgressChanged, Sub(current, total, fileName, startTime) progress.Add($"{current}/{total} {fileName}")
         AddHandler engine.ExtractionCompleted, Sub(ok, err, total, freed, elapsed) completed = {ok, err, total, freed}
 
-        Assert.Equal((2, totalSize), Await engine.ExtractZipsAsync(root))
+        Assert.Equal((2, totalSize), Await engine.ScanZipsAsync(root))
         Await engine.StartExtractionAsync(root)
 
         Assert.Equal("new a", File.ReadAllText(Path.Combine(root, "a.txt")))
@@ -73,7 +73,7 @@ Public Class ExtractionEngineTests
     <Fact>
     Public Async Function FolderWithoutZipsScansAsNothing() As Task
         File.WriteAllText(Path.Combine(root, "readme.txt"), "no archives here")
-        Assert.Equal((0, 0L), Await New ExtractionEngine().ExtractZipsAsync(root))
+        Assert.Equal((0, 0L), Await New ExtractionEngine().ScanZipsAsync(root))
     End Function
 
     <Fact>
