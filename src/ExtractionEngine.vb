@@ -31,7 +31,7 @@ Public Class ExtractionEngine
     ''' </summary>
     Public Shared Function FormatDuration(ByVal seconds As Integer) As String
         If seconds < 0 Then seconds = 0
-        Dim ts As TimeSpan = TimeSpan.FromSeconds(CLng(seconds))
+        Dim ts As TimeSpan = TimeSpan.FromSeconds(seconds)
         If ts.Hours > 0 Then
             Return ts.ToString("hh\:mm\:ss")
         Else
